@@ -272,9 +272,6 @@ Public Class MainForm
                 substack = StackNum
                 pagestack = InStr(substack, dataDocument, "center;'>") + 9
                 StackNum = InStr(pagestack, dataDocument, "</td>")
-                substack = StackNum
-                pagestack = InStr(substack, dataDocument, "center;'>") + 9
-                StackNum = InStr(pagestack, dataDocument, "</td>")
                 ProxyList(ProxyNum1).Type = Mid(dataDocument, pagestack, StackNum - pagestack)
                 substack = StackNum
                 pagestack = InStr(substack, dataDocument, "center;'>") + 9
