@@ -6,7 +6,7 @@ Public Class DownloadRunTests
             Dim log As String = board.Download("1")
 
             Assert.Contains("ascii2d/" & vbCrLf & "anime -> cat.png", log)
-            Assert.Contains("leaf/" & vbCrLf & "game -> ..\..\x.png", log)
+            Assert.Contains("leaf/" & vbCrLf & "..\..\up -> u.png", log)
             Assert.Contains("anime -> 桜.png" & vbCrLf & " DownAddress:http://board.sweetnote.com/files/ascii2d/anime/%E6%A1%9C.png", log)
             Assert.Contains("DownloadFile:桜.png", log)
             Assert.Equal("sakura", board.Saved("anime/桜.png"))
@@ -21,6 +21,8 @@ Public Class DownloadRunTests
             Assert.Contains("Error:wide.jpe", log)
             Assert.Contains("Error:..\..\x.png", log)
             Assert.False(File.Exists(Path.Combine(board.Work, "out/x.png")))
+            Assert.Contains("Error:u.png", log)
+            Assert.False(Directory.Exists(Path.Combine(board.Work, "up")))
             Assert.True(board.Form.Button1.Enabled)
 
             Assert.Contains("PassFile:桜.png", board.Download("1"))

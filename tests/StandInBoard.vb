@@ -14,7 +14,7 @@ Public Class StandInBoard
               " && printf cat > board/ascii2d/anime/cat.png && printf sakura > board/ascii2d/anime/桜.png" &
               " && printf sky > board/ascii2d/photo/sky.gif && printf wide > board/ascii2d/photo/wide.jpeg" &
               " && printf key > board/leaf/game/key.png && printf tree > board/leaf/game/tree.png" &
-              " && printf x > 'board/leaf/game/..\..\x.png'" &
+              " && printf x > 'board/leaf/game/..\..\x.png' && mkdir 'board/leaf/..\..\up' && printf u > 'board/leaf/..\..\up/u.png'" &
               " && printf old > out/sweetnote/anime/cat.png && : > out/sweetnote/photo/sky.gif")
         Dim start As New ProcessStartInfo("bash", """" & Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../stubs/start.sh") & """ """ & Work & "/board"" 2") With {.UseShellExecute = False}
         Server = Process.Start(start)
