@@ -101,13 +101,13 @@ Module BoardStandIn
     ' "<section>/" is page 0 and "<section>/page<N>.html" page N; a page past the last is not found.
     Function ListPage(request As String) As String
         Dim slash As Integer = request.IndexOf("/"c)
-        If slash < 0 OrElse Not Sections.ContainsKey(request.Substring(0, slash)) Then Return NotFoundPage
+        Dim entries As List(Of Entry) = Nothing
+        If slash < 0 OrElse Not Sections.TryGetValue(request.Substring(0, slash), entries) Then Return NotFoundPage
         Dim section As String = request.Substring(0, slash)
         Dim rest As String = request.Substring(slash + 1)
         Dim pageNumber As Integer = 0
         If rest <> "" AndAlso Not (rest.StartsWith("page") AndAlso rest.EndsWith(".html") AndAlso
                                    Integer.TryParse(rest.Substring(4, rest.Length - 9), pageNumber)) Then Return NotFoundPage
-        Dim entries As List(Of Entry) = Sections(section)
         If pageNumber < 0 OrElse (pageNumber > 0 AndAlso pageNumber * EntriesPerPage >= entries.Count) Then Return NotFoundPage
         Dim html As New StringBuilder("<html><head><meta charset=""EUC-JP""></head><body>" & vbLf)
         For Each item In entries.Skip(pageNumber * EntriesPerPage).Take(EntriesPerPage)
