@@ -189,13 +189,15 @@ Public Class MainForm
                     Dim Proxy1 As New WebProxy(ComboBox1.Text)
                     wc.Proxy = Proxy1
                 End If
+                ' Emptied first: a failed request leaves it unset, and it would keep the previous entry's page.
+                Dim pageSubDoc As String = ""
                 Dim DownStream2 As Stream = wc.OpenRead(downPage)
                 Dim ReadStream2 As New StreamReader(DownStream2, System.Text.Encoding.GetEncoding(51932))
-                Dim pageSubDoc As String = ReadStream2.ReadToEnd()
+                pageSubDoc = ReadStream2.ReadToEnd()
                 DownStream2.Close()
                 wc.Dispose()
-                ' An error page stores an empty address and flag 4, so the download loop only
-                ' reports it.
+                ' An error page or a failed request stores an empty address and flag 4, so the
+                ' download loop only reports it.
                 If InStr(pageSubDoc, "HTTP 403 アクセス不可") <> 0 Or InStr(pageSubDoc, "File Not Found") <> 0 Or pageSubDoc = "" Then
                     ToolStripStatusLabel1.Text = "Page " & DownHttp.Page & ":" & DownNum1 & ": アクセス不可"
                     DownFile(DownNum1).DownAddress = ""

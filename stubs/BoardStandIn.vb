@@ -90,6 +90,7 @@ Module BoardStandIn
         If body Is Nothing Then
             body = EucJp.GetBytes(page)
             context.Response.ContentType = "text/html; charset=EUC-JP"
+            If page = NotFoundPage Then context.Response.StatusCode = 404
         End If
         context.Response.ContentLength64 = body.Length
         context.Response.OutputStream.Write(body, 0, body.Length)

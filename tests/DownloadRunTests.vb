@@ -17,8 +17,9 @@ Public Class DownloadRunTests
             ' A zero-length file is fetched again.
             Assert.Contains("DownloadFile:sky.gif", log)
             Assert.Equal("sky", board.Saved("photo/sky.gif"))
-            ' The tag is three letters, so "wide.jpeg" is asked for as "?t=jpe", which the board does not hold.
+            ' The tag is three letters, so "wide.jpeg" is asked for as "?t=jpe", which the board answers with 404 just after sky.gif.
             Assert.Contains("Error:wide.jpe", log)
+            Assert.False(File.Exists(Path.Combine(board.Work, "out/sweetnote/photo/wide.jpe")))
             Assert.Contains("Error:..\..\x.png", log)
             Assert.False(File.Exists(Path.Combine(board.Work, "out/x.png")))
             Assert.Contains("Error:u.png", log)
