@@ -61,9 +61,9 @@ Public Class MainForm
         Dim UrlAddress As String
         Dim FilePath As String
         Dim FileInfos As FileInfo
-        ' DownNum1 is one past the last entry filled in this run, and this loop includes that
-        ' index. The flag and empty-address test decides what is acted on.
-        For i = 0 To DownNum1
+        ' DownNum1 is one past the last entry filled in this run, so that slot, which may hold an
+        ' earlier run's entry, is left out. The flag and empty-address test decides what is acted on.
+        For i = 0 To DownNum1 - 1
             ' Flags set in this form: 2 means an address was found, 3 means the file is already on
             ' disk, 4 means the lookup failed or the path was rejected.
             If DownFile(i).DownStatusFlag = 2 And (DownFile(i).DownAddress <> "") Then
