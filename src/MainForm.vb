@@ -65,7 +65,7 @@ Public Class MainForm
         ' earlier run's entry, is left out. The flag and empty-address test decides what is acted on.
         For i = 0 To DownNum1 - 1
             ' Flags set in this form: 2 means an address was found, 3 means the file is already on
-            ' disk, 4 means the lookup failed or the path was rejected.
+            ' disk, 4 means the lookup or the download failed or the path was rejected.
             If DownFile(i).DownStatusFlag = 2 And (DownFile(i).DownAddress <> "") Then
                 ToolStripStatusLabel1.Text = "ファイルチェック中:" & DownFile(i).DownFileName & "." & DownFile(i).DownFileTAG & vbCrLf
                 TextBox1.Text &= "CheckFile:" & DownFile(i).DownFileName & "." & DownFile(i).DownFileTAG & vbCrLf
@@ -97,8 +97,14 @@ Public Class MainForm
                     ToolStripStatusLabel1.Text = "ダウンロード開始:" & DownFile(i).DownFileName & "." & DownFile(i).DownFileTAG & vbCrLf
                     TextBox1.Text &= "DownloadFile:" & DownFile(i).DownFileName & "." & DownFile(i).DownFileTAG & vbCrLf
                     Refresh()
+                    Err.Clear()
                     wc.DownloadFile(DownFile(i).DownAddress, FilePath)
                     wc.Dispose()
+                    ' A failed download is reported and marked like a failed lookup.
+                    If Err.Number <> 0 Then
+                        TextBox1.Text &= "Error:" & DownFile(i).DownFileName & "." & DownFile(i).DownFileTAG & vbCrLf
+                        DownFile(i).DownStatusFlag = 4
+                    End If
                 Else
                     ToolStripStatusLabel1.Text = "既にファイルが存在しました:" & DownFile(i).DownFileName & "." & DownFile(i).DownFileTAG & vbCrLf
                     TextBox1.Text &= "PassFile:" & DownFile(i).DownFileName & "." & DownFile(i).DownFileTAG & vbCrLf
