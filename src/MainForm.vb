@@ -350,7 +350,12 @@ Public Class MainForm
             ' Resetting the count makes the new list fill from slot 0.
             ProxyNum1 = 0
             TextBox1.Text = "Proxy List" & vbCrLf
-            GetterProxy()
+            ' An unreachable list site or a cell that does not parse is shown, not left to end the program.
+            Try
+                GetterProxy()
+            Catch ex As Exception
+                ToolStripStatusLabel1.Text = "GetterProxy 一覧取得エラー"
+            End Try
         Else
             ComboBox1.Items.Clear()
         End If

@@ -25,5 +25,12 @@ Public Class ProxyTests
             Assert.DoesNotContain("DownloadFile:", log)
             Assert.False(Directory.Exists(board.Work & "/unsaved"))
         End Using
+
+        ' With the stand-in stopped, the list site cannot be reached.
+        Using form As New MainForm
+            form.Show()
+            form.CheckBox1.Checked = True
+            Assert.Equal("GetterProxy 一覧取得エラー", form.ToolStripStatusLabel1.Text)
+        End Using
     End Sub
 End Class
