@@ -39,8 +39,9 @@ Module MainModule
     Public HNum2 As Integer
     Public MainStatus As Integer '0=form1，1=form2，2=form3a,3=form3b，4=form4，5=form5
     ''' <summary>
-    ''' Only single bytes "%0" to "%7" and three-byte "%E" sequences are decoded; "%C", "%D",
-    ''' lowercase "%e" and any other sequence stay as they are.
+    ''' Only single bytes "%0" to "%7" and "%E" sequences are decoded, "%E" as three bytes when two
+    ''' "%8" to "%B" bytes follow and else as one; "%C", "%D", lowercase "%e" and any other
+    ''' sequence stay as they are.
     ''' </summary>
     Function Url_Decode(ByVal UrlString As String) As String
         Dim aw As String, lh As Integer, at As Double, ps As Double
@@ -62,6 +63,14 @@ Module MainModule
                 Case "C", "D"
                     ps = 0
                 Case "E"
+                    If Not Mid(StrA, wt + 3, 6) Like "%[89AB]?%[89AB]?" Then
+                        ' Without two continuation bytes after it, this is the one byte that
+                        ' Url_Encode writes for U+00E0 to U+00EF.
+                        ps = Val("&H" & Mid(StrA, wt + 1, 2))
+                        StrA = Left(StrA, wt - 1) & ChrW(ps) & Mid(StrA, wt + 3, Len(StrA))
+                        lh = wt
+                        Continue For
+                    End If
                     ' The "%" signs at wt+3 and wt+6 are skipped.
                     at = Val("&H" & Mid(StrA, wt + 1, 2) _
                         & Mid(StrA, wt + 4, 2) & Mid(StrA, wt + 7, 2))

@@ -7,6 +7,7 @@ Public Class UrlCodingTests
         Assert.Equal("%41", Url_Decode("%2541"))
         Assert.Equal("%C3%A9 %D0%90 %e4%b8%ad", Url_Decode("%C3%A9 %D0%90 %e4%b8%ad"))
         Assert.Equal("中", Url_Decode("%E4%B8%AD"))
+        Assert.Equal("è中é", Url_Decode(Url_Encode("è中é")))
     End Sub
 
     <Fact>
