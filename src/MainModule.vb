@@ -44,48 +44,48 @@ Module MainModule
     ''' sequence stay as they are.
     ''' </summary>
     Function Url_Decode(ByVal UrlString As String) As String
-        Dim aw As String, lh As Integer, at As Double, ps As Double
-        Dim wt As Integer
+        Dim hexDigit As String, searchStart As Integer, utf8Value As Double, charCode As Double
+        Dim percentAt As Integer
         Dim StrA As String
         StrA = UrlString
-        For lh = 1 To Len(StrA)
-            wt = InStr(lh, StrA, "%")
-            If wt <> 0 Then
-                aw = Mid(StrA, wt + 1, 1)
-                Select Case aw
+        For searchStart = 1 To Len(StrA)
+            percentAt = InStr(searchStart, StrA, "%")
+            If percentAt <> 0 Then
+                hexDigit = Mid(StrA, percentAt + 1, 1)
+                Select Case hexDigit
                 Case "0" To "7"
-                    ps = Val("&H" & Mid(StrA, wt + 1, 2))
-                    StrA = Left(StrA, wt - 1) _
-                        & ChrW(ps) & Mid(StrA, wt + 3, Len(StrA))
+                    charCode = Val("&H" & Mid(StrA, percentAt + 1, 2))
+                    StrA = Left(StrA, percentAt - 1) _
+                        & ChrW(charCode) & Mid(StrA, percentAt + 3, Len(StrA))
                     ' The next search starts just past the new character, so a decoded "%" cannot
                     ' start another sequence.
-                    lh = wt
+                    searchStart = percentAt
                 Case "C", "D"
-                    ps = 0
+                    charCode = 0
                 Case "E"
-                    If Not Mid(StrA, wt + 3, 6) Like "%[89AB]?%[89AB]?" Then
+                    If Not Mid(StrA, percentAt + 3, 6) Like "%[89AB]?%[89AB]?" Then
                         ' Without two continuation bytes after it, this is the one byte that
                         ' Url_Encode writes for U+00E0 to U+00EF.
-                        ps = Val("&H" & Mid(StrA, wt + 1, 2))
-                        StrA = Left(StrA, wt - 1) & ChrW(ps) & Mid(StrA, wt + 3, Len(StrA))
-                        lh = wt
+                        charCode = Val("&H" & Mid(StrA, percentAt + 1, 2))
+                        StrA = Left(StrA, percentAt - 1) & ChrW(charCode) & Mid(StrA, percentAt + 3, Len(StrA))
+                        searchStart = percentAt
                         Continue For
                     End If
-                    ' The "%" signs at wt+3 and wt+6 are skipped.
-                    at = Val("&H" & Mid(StrA, wt + 1, 2) _
-                        & Mid(StrA, wt + 4, 2) & Mid(StrA, wt + 7, 2))
+                    ' The "%" signs at percentAt+3 and percentAt+6 are skipped.
+                    utf8Value = Val("&H" & Mid(StrA, percentAt + 1, 2) _
+                        & Mid(StrA, percentAt + 4, 2) & Mid(StrA, percentAt + 7, 2))
                     ' This reverses Url_Encode: &HE4B8AD gives &H4000 + &HE00 + &H2D = U+4E2D.
-                    ps = (at And 983040) / 16 _
-                         + (at And 16128) / 4 _
-                         + (at And 63)
-                    StrA = Left(StrA, wt - 1) & ChrW(ps) _
-                        & Mid(StrA, wt + 9, Len(StrA))
-                    lh = wt
+                    charCode = (utf8Value And 983040) / 16 _
+                         + (utf8Value And 16128) / 4 _
+                         + (utf8Value And 63)
+                    StrA = Left(StrA, percentAt - 1) & ChrW(charCode) _
+                        & Mid(StrA, percentAt + 9, Len(StrA))
+                    searchStart = percentAt
                 Case Else
-                    ps = 0
+                    charCode = 0
                 End Select
             End If
-        Next lh
+        Next searchStart
         url_decode = StrA
     End Function
     ''' <summary>
@@ -94,20 +94,20 @@ Module MainModule
     ''' </summary>
     Function Url_Encode(ByVal UrlString As String) As String
         
-        Dim i As Integer, lngAsc As Double
+        Dim i As Integer, dblAsc As Double
         Dim strTemp As String = "", strSix As String, dblSix As Double
         For i = 1 To Len(UrlString)
-            lngAsc = AscW(Mid(UrlString, i, 1))
-            Select Case lngAsc
+            dblAsc = AscW(Mid(UrlString, i, 1))
+            Select Case dblAsc
                 Case 0 To 255
                     ' The "0" pad keeps values below 16 at two digits, so 10 gives "%0A".
-                    strTemp = strTemp & "%" & Right("0" & Trim(Hex(lngAsc)), 2)
+                    strTemp = strTemp & "%" & Right("0" & Trim(Hex(dblAsc)), 2)
                 Case Is > 255
                     ' 14712960 is &HE08080, the fixed bits of a three-byte UTF-8 sequence; U+4E2D
                     ' gives &HE4B8AD, written "%E4%B8%AD".
-                    dblSix = (lngAsc And 61440) * 16 + _
-                             (lngAsc And 4032) * 4 + _
-                             (lngAsc And 63) + 14712960
+                    dblSix = (dblAsc And 61440) * 16 + _
+                             (dblAsc And 4032) * 4 + _
+                             (dblAsc And 63) + 14712960
                     strSix = Right("000000" & Trim(Hex(dblSix)), 6)
                     strTemp = strTemp & "%" & Mid(strSix, 1, 2) & _
                               "%" & Mid(strSix, 3, 2) & _
