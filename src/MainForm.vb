@@ -131,7 +131,7 @@ Public Class MainForm
     Sub DocuComp(httppath As String)
         'ドキュメント取得
         On Error Resume Next
-        Dim pageDOc As String
+        Dim pageDoc As String
         Dim downPage As String
         Dim substack As Integer
         Dim pagestack As Integer
@@ -142,7 +142,7 @@ Public Class MainForm
         DownStream1 = wc.OpenRead(httppath)
         ' Code page 51932 is EUC-JP; the page text is decoded with it.
         ReadStream1 = New StreamReader(DownStream1, System.Text.Encoding.GetEncoding(51932))
-        pageDOc = ReadStream1.ReadToEnd()
+        pageDoc = ReadStream1.ReadToEnd()
         substack = 1
         pagestack = 1
         DownStream1.Close()
@@ -150,7 +150,7 @@ Public Class MainForm
         ToolStripStatusLabel1.Text = "HTTP取得データの解析中 : " & DownNum1
         Refresh()
         ' An empty page or "File Not Found" sets pagestack to 0, so no entries are parsed.
-        If InStr(pageDOc, "File Not Found") <> 0 Or pageDOc = "" Then
+        If InStr(pageDoc, "File Not Found") <> 0 Or pageDoc = "" Then
             ToolStripStatusLabel1.Text = "HTTP取得エラー"
             Refresh()
             pagestack = 0
@@ -158,39 +158,39 @@ Public Class MainForm
         While pagestack <> 0
             ' substack moves past each marker so the next search finds the next entry. The loop
             ' ends when no marker remains.
-            pagestack = InStr(substack, pageDOc, "entry-category"">")
+            pagestack = InStr(substack, pageDoc, "entry-category"">")
             If pagestack <> 0 Then
                 ' The category is the text between the section header and "/\">". For
                 ' "leaf/abc/\">" it is "abc".
-                Dim headerStart As Integer = InStr(pagestack, pageDOc, DownHttp.Header1) + Len(DownHttp.Header1)
-                Dim headerCount As Integer = InStr(pagestack, pageDOc, "/"">") - headerStart
-                DownFile(DownNum1).CatalogName = Mid(pageDOc, headerStart, headerCount)
+                Dim headerStart As Integer = InStr(pagestack, pageDoc, DownHttp.Header1) + Len(DownHttp.Header1)
+                Dim headerCount As Integer = InStr(pagestack, pageDoc, "/"">") - headerStart
+                DownFile(DownNum1).CatalogName = Mid(pageDoc, headerStart, headerCount)
                 substack = headerStart
                 TextBox1.Text &= DownFile(DownNum1).CatalogName
                 '-----------------
-                pagestack = InStr(substack, pageDOc, "<script type=")
+                pagestack = InStr(substack, pageDoc, "<script type=")
                 ' Plus 5 skips "1 = '". The name runs to the next "';" and is URL-decoded.
-                headerStart = InStr(pagestack, pageDOc, "1 = '") + 5
-                headerCount = InStr(pagestack, pageDOc, "';") - headerStart
-                Dim snName As String = Url_Decode(Mid(pageDOc, headerStart, headerCount))
+                headerStart = InStr(pagestack, pageDoc, "1 = '") + 5
+                headerCount = InStr(pagestack, pageDoc, "';") - headerStart
+                Dim snName As String = Url_Decode(Mid(pageDoc, headerStart, headerCount))
                 substack = headerStart
                 '-----------------
-                pagestack = InStr(substack, pageDOc, "snurl_")
-                headerStart = InStr(pagestack, pageDOc, "2 = '") + 5
-                headerCount = InStr(pagestack, pageDOc, "';") - headerStart
+                pagestack = InStr(substack, pageDoc, "snurl_")
+                headerStart = InStr(pagestack, pageDoc, "2 = '") + 5
+                headerCount = InStr(pagestack, pageDoc, "';") - headerStart
                 substack = headerStart
                 ' The tag is the three characters after "?t=". It is used as both the saved file
                 ' extension and the query value.
-                headerStart = InStr(substack, pageDOc, "?t=") + 3
-                Dim snDate As String = Mid(pageDOc, headerStart, 3)
+                headerStart = InStr(substack, pageDoc, "?t=") + 3
+                Dim snTag As String = Mid(pageDoc, headerStart, 3)
                 substack = headerStart
                 DownFile(DownNum1).DownFileName = snName
-                DownFile(DownNum1).DownFileTAG = snDate
-                TextBox1.Text &= " -> " & snName & "." & snDate & vbCrLf
+                DownFile(DownNum1).DownFileTAG = snTag
+                TextBox1.Text &= " -> " & snName & "." & snTag & vbCrLf
                 '-----------------------------
-                ToolStripStatusLabel1.Text = "ダウンロードパスの解析中:" & DownHttp.Header1 & snName & "?t=" & snDate
+                ToolStripStatusLabel1.Text = "ダウンロードパスの解析中:" & DownHttp.Header1 & snName & "?t=" & snTag
                 Refresh()
-                downPage = "http://board.sweetnote.com/:images/board/" & DownHttp.Header1 & snName & "?t=" & snDate
+                downPage = "http://board.sweetnote.com/:images/board/" & DownHttp.Header1 & snName & "?t=" & snTag
                 If CheckBox1.Checked = True Then
                     Dim Proxy1 As New WebProxy(ComboBox1.Text)
                     wc.Proxy = Proxy1
@@ -215,9 +215,9 @@ Public Class MainForm
                     ' The address comes from the last "src=" in the page. For `src="x.jpg" />`,
                     ' src= is at 1, so the start is 6; "/>" is at 13, so the length is 13-6-2 = 5,
                     ' giving "x.jpg".
-                    Dim headStr3 As Integer = InStrRev(pageSubDoc, "src=") + 5
-                    Dim headCount3 As Integer = InStrRev(pageSubDoc, "/>") - headStr3 - 2
-                    DownFile(DownNum1).DownAddress = Mid(pageSubDoc, headStr3, headCount3)
+                    Dim addressStart As Integer = InStrRev(pageSubDoc, "src=") + 5
+                    Dim addressCount As Integer = InStrRev(pageSubDoc, "/>") - addressStart - 2
+                    DownFile(DownNum1).DownAddress = Mid(pageSubDoc, addressStart, addressCount)
                     DownFile(DownNum1).DownStatusFlag = 2
                     TextBox1.Text &= " DownAddress:" & DownFile(DownNum1).DownAddress & vbCrLf
                     Refresh()
