@@ -301,18 +301,18 @@ Public Class MainForm
         End While
         ' Picks the lowest ResTime below 100. With times 2.1, 0.8, 1.5 it picks index 1. If the
         ' list is empty or no time is below 100, index 0 is used.
-        Dim shoot1 As Single
-        Dim Last1 As Single
+        Dim fastestTime As Single
+        Dim fastestIndex As Integer
         Dim i As Integer
-        shoot1 = 100
-        Last1 = 0
+        fastestTime = 100
+        fastestIndex = 0
         For i = 0 To ProxyNum1 - 1
-            If ProxyList(i).ResTime < shoot1 Then
-                shoot1 = ProxyList(i).ResTime
-                Last1 = i
+            If ProxyList(i).ResTime < fastestTime Then
+                fastestTime = ProxyList(i).ResTime
+                fastestIndex = i
             End If
         Next
-        ProxyFast = CInt(Last1)
+        ProxyFast = fastestIndex
         TextBox1.Text &= "Fast Proxy :" & ProxyList(ProxyFast).ProxyIP & " " & ProxyList(ProxyFast).ResTime & vbCrLf
         Refresh()
     End Sub
