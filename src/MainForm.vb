@@ -58,7 +58,6 @@ Public Class MainForm
         Next
         '-----------------------------------------
         Dim i As Integer
-        Dim UrlAddress As String
         Dim FilePath As String
         Dim FileInfos As FileInfo
         ' DownNum1 is one past the last entry filled in this run, so that slot, which may hold an
@@ -81,8 +80,6 @@ Public Class MainForm
                     DownFile(i).DownStatusFlag = 4
                     Continue For
                 End If
-                UrlAddress = DownFile(i).DownAddress
-                Dim uri As New Uri(UrlAddress)
                 FileInfos = New FileInfo(FilePath)
                 If Not Directory.Exists(FileToPath & "\" & DownFile(i).CatalogName) Then
                     Directory.CreateDirectory(FileToPath & "\" & DownFile(i).CatalogName)
