@@ -1,6 +1,6 @@
 #!/usr/bin/env bash
 # The one test command: installs what this machine lacks, builds, and runs every test under mono
-# in a virtual display (the jobs' tests open MainForm).
+# in a virtual display (the download and proxy tests open MainForm).
 set -euo pipefail
 cd "$(dirname "$0")/.."
 need="mono-runtime mono-devel libmono-system-windows-forms4.0-cil libmono-i18n-cjk4.0-cil xvfb xauth"
